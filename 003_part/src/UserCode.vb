@@ -179,7 +179,7 @@ Public Module UserCode
                     userRow = OO_00oOO.Tables("用户").Rows(0)
                     userRow("用户名") = userName
                     userRow("密码") = encryptedPwd
-                    ProjectConfig.SaveConfigValue("reguser2" & OO_00oOO.ComputerId, userName)
+                    ProjectConfig.SaveConfigValue("reguser" & OO_00oOO.ComputerId, userName)
                     userRow.Save()
                     MessageBox.Show("用户注册成功!请重新运行程序!")
                     Syscmd.Project.Exit()
