@@ -5,7 +5,7 @@ Friend Module Ui
     Private ReadOnly Jobs As New Concurrent.BlockingCollection(Of Action)
     Private UiThread As Threading.Thread
     Friend ReadOnly Messages As New List(Of String)
-    Friend Answer As DialogResult, SavePath As String, OnModal As Action(Of Form)
+    Friend Answer As DialogResult, SavePath, Dir As String, OnModal As Action(Of Form)
 
     Friend Sub Run(body As Action)
         If UiThread Is Nothing Then
@@ -55,24 +55,33 @@ Friend Module Ui
 
     ' Opens a fresh copy of project/ as the start does.
     Friend Function Fresh() As String
-        Dim dir = Path.Combine(Path.GetTempPath(), "fox" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
+        Dir = Path.Combine(Path.GetTempPath(), "fox" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Dir)
         For Each f In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "project"))
-            File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
+            File.Copy(f, Path.Combine(Dir, Path.GetFileName(f)))
         Next
-        Host.OpenProject(dir)
+        Host.OpenProject(Dir)
         Messages.Clear()
         Answer = DialogResult.Yes
-        Environment.SetEnvironmentVariable("FOXTABLE_DATASOURCE", Path.Combine(dir, "server.db"))
-        Environment.SetEnvironmentVariable("FOXTABLE_MAIL_PICKUP", Path.Combine(dir, "mail"))
-        Return dir
+        Environment.SetEnvironmentVariable("FOXTABLE_DATASOURCE", Path.Combine(Dir, "server.db"))
+        Environment.SetEnvironmentVariable("FOXTABLE_MAIL_PICKUP", Path.Combine(Dir, "mail"))
+        Return Dir
     End Function
 
     ' A fresh project with a user registered on this computer, started into the main window.
-    Friend Function Started() As Form
+    Friend Function Started(Optional seed As Action = Nothing) As Form
         Fresh()
+        seed?.Invoke()
         ProjectConfig.SaveConfigValue("reguser" & OO_00oOO.ComputerId, "张律师")
         Return Host.Start()
+    End Function
+
+    ' Adds a row as a user does in a grid: column, value, column, value...; then saves its table.
+    Friend Function AddRow(table As String, ParamArray values() As Object) As Row
+        Dim r = OO_00oOO.Tables(table).AddNew()
+        For i = 0 To values.Length - 1 Step 2 : r(CStr(values(i))) = values(i + 1) : Next
+        OO_00oOO.DataTables(table.Split("."c).Last()).Save()
+        Return r
     End Function
 
     Friend Function Ctl(form As String, name As String) As Object
@@ -83,8 +92,9 @@ Friend Module Ui
         CType(Ctl(form, name), Button).PerformClick()
     End Sub
 
+    ' Reads one value from a database file, by default one of the project folder's.
     Friend Function Query(db As String, sql As String) As Object
-        Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db), k = c.CreateCommand()
+        Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(Dir, db)), k = c.CreateCommand()
             c.Open()
             k.CommandText = sql
             Return k.ExecuteScalar()

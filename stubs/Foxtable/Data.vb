@@ -57,7 +57,6 @@ Public Class DataTable
     End Sub
 
     Public Sub Save()
-        For Each v In TableList.Values.Where(Function(x) x.DT Is Me) : v.BS.EndEdit() : Next
         SaveRows(T.Rows.Cast(Of Data.DataRow).ToList())
     End Sub
 

@@ -20,6 +20,8 @@ Namespace WinForm
                     tabs.TabPages.Add(tp)
                 Next
                 Dim menu As New MenuStrip
+                menu.Items.Add("新增行", Nothing, Sub() Tables(tabs.SelectedTab.Text).AddNew())
+                menu.Items.Add("保存", Nothing, Sub() DataTables(tabs.SelectedTab.Text).Save())
                 For Each d In Defs.Where(Function(x) x(0) = "form")
                     menu.Items.Add(d(1), Nothing, Sub() Forms(d(1)).Open(Integer.MaxValue, Integer.MaxValue))
                 Next
@@ -35,7 +37,7 @@ Namespace WinForm
         End Sub
 
         Private Function Grid(t As Table) As DataGridView
-            Dim g As New DataGridView With {.DataSource = t.BS, .Size = New Drawing.Size(620, 150)}
+            Dim g As New DataGridView With {.DataSource = t.BS, .Size = New Drawing.Size(620, 150), .AllowUserToAddRows = False}
             t.Grids.Add(g)
             AddHandler g.DataBindingComplete, Sub() t.Arrange()
             AddHandler g.Disposed, Sub() t.Grids.Remove(g)
