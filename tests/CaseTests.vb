@@ -51,4 +51,126 @@ Public Class CaseTests
                 Assert.Equal(1L, Query("lawyer.db", "select count(*) from 案件信息"))
             End Sub)
     End Sub
+
+    Private Shared Sub Press(form As String, button As String, message As String)
+        Messages.Clear()
+        Click(form, button)
+        Assert.Equal({message}, Messages)
+    End Sub
+
+    <Fact> Public Sub CaseEditorChecksSavesAndDropsAnUnnamedNewCase()
+        Run(Sub()
+                Started()
+                OO_00oOO.Tables("案件信息").AddNew()
+                OO_00oOO.Forms("案件编辑").Open(Integer.MaxValue, Integer.MaxValue)
+                Assert.Equal("民事", Ctl("案件编辑", "ComboBox1").Text)
+                Press("案件编辑", "Button1", "请输入案件名称!")
+                Ctl("案件编辑", "TextBox1").Text = "甲诉乙"
+                Press("案件编辑", "Button1", "请输入当事人!")
+                Ctl("案件编辑", "TextBox2").Text = "甲"
+                Press("案件编辑", "Button1", "保存成功!")
+                Assert.Equal(1L, Query("lawyer.db", "select count(*) from 案件信息 where 案件名称='甲诉乙' and 案件类型='民事'"))
+                OO_00oOO.Forms("案件编辑").Close()
+                OO_00oOO.Tables("案件信息").AddNew()
+                OO_00oOO.Forms("案件编辑").Open(Integer.MaxValue, Integer.MaxValue)
+                OO_00oOO.Forms("案件编辑").Close()
+                Assert.Equal({"甲诉乙"}, Names("案件信息"))
+            End Sub)
+    End Sub
+
+    <Fact> Public Sub ProgressAndCaseLawOfACase()
+        Run(Sub()
+                Started()
+                Dim id = AddRow("案件信息", "案件名称", "甲诉乙")("_Identify")
+                OO_00oOO.Forms("案件编辑").Open(Integer.MaxValue, Integer.MaxValue)
+                Click("案件编辑", "Button2")
+                Click("案件编辑", "Button2")
+                Press("案件编辑", "Button4", "案件进展不允许为空!")
+                For Each r In OO_00oOO.Tables("案件信息.案件进展").Rows : r("案件进展") = "立案" : Next
+                Press("案件编辑", "Button4", "保存成功!")
+                Press("案件编辑", "Button3", "案件进展已删除!")
+                Assert.Equal(1L, Query("lawyer.db", $"select count(*) from 案件进展 where 案件ID={id}"))
+                Click("案件编辑", "Button5")
+                Assert.Equal("法规", OO_00oOO.Tables("案件信息.案例法规库").Current("类型"))
+                Press("案件法规", "Button1", "请输入--主题内容")
+                Ctl("案件法规", "TextBox1").Text = "合同法"
+                Press("案件法规", "Button1", "请至少输入一个关键词!")
+                Ctl("案件法规", "TextBox4").Text = "违约"
+                Press("案件法规", "Button1", "请选择一个分类!")
+                Ctl("案件法规", "DropBox1").Text = "民法"
+                Press("案件法规", "Button1", "保存成功")
+                Assert.False(OO_00oOO.Forms("案件法规").Opened)
+                Assert.Equal(1L, Query("lawyer.db", $"select count(*) from 案例法规库 where 案件ID={id} and 类型='法规' and 关键词2='违约'"))
+                Click("案件编辑", "Button5")
+                Click("案件法规", "Button2")
+                Assert.Equal({"合同法"}, Names("案件信息.案例法规库", "主题"))
+                Press("案件编辑", "Button6", "案例法规已删除!")
+                Assert.Equal(0L, Query("lawyer.db", "select count(*) from 案例法规库"))
+            End Sub)
+    End Sub
+
+    <Fact> Public Sub CauseDropDownsPickTheNodesLevel()
+        Run(Sub()
+                Started()
+                AddRow("案由分类", "一级", "民事", "二级", "合同纠纷", "三级", "买卖合同纠纷", "四级", "分期付款买卖合同纠纷")
+                AddRow("案件信息", "案件名称", "甲诉乙")
+                OO_00oOO.Forms("案件编辑").Open(Integer.MaxValue, Integer.MaxValue)
+                Dim path As Integer() = {}
+                For Each expected In {"合同纠纷", "买卖合同纠纷", "分期付款买卖合同纠纷"}
+                    path = path.Concat({0}).ToArray()
+                    Click("案件编辑", "DropBox1_Drop")
+                    Dim node = CType(Ctl("案由选择", "TreeView1"), Windows.Forms.TreeView).Nodes(0)
+                    For Each i In path : node = node.Nodes(i) : Next
+                    ClickNode(node)
+                    Assert.Equal(expected, OO_00oOO.Tables("案件信息").Current("案由分类"))
+                    Assert.Equal(expected, Ctl("案件编辑", "DropBox1").Text)
+                    Assert.False(OO_00oOO.Forms("案由选择").Opened)
+                Next
+                OO_00oOO.Forms("案件信息").Open(Integer.MaxValue, Integer.MaxValue)
+                Click("案件信息", "DropBox1_Drop")
+                Dim tree = CType(Ctl("案由查询", "TreeView1"), Windows.Forms.TreeView)
+                ClickNode(tree.Nodes(0).Nodes(0))
+                Assert.Equal("合同纠纷", Ctl("案件信息", "DropBox1").Text)
+            End Sub)
+    End Sub
+
+    <Fact> Public Sub StatisticsOfAYear()
+        Run(Sub()
+                Started()
+                AddRow("案件信息", "案件名称", "甲", "受理日期", #2025-03-01#, "标的额", 1000, "代理费", 300, "扣除税费", 20)
+                AddRow("案件信息", "案件名称", "乙", "受理日期", #2025-12-31#, "标的额", 500, "代理费", 200, "扣除税费", 10)
+                AddRow("案件信息", "案件名称", "丙", "受理日期", #2024-06-01#, "标的额", 9, "代理费", 9, "扣除税费", 9)
+                OO_00oOO.Forms("案件统计").Open(Integer.MaxValue, Integer.MaxValue)
+                Assert.Equal(11, Ctl("案件统计", "ComboBox1").Items.Count)
+                Ctl("案件统计", "ComboBox1").Text = "2025"
+                Click("案件统计", "Button1")
+                Dim labels = Enumerable.Range(7, 5).Select(Function(i) CStr(Ctl("案件统计", "Label" & i).Text))
+                Assert.Equal({"2件", "1500元", "500元", "30元", "470元"}, labels)
+            End Sub)
+    End Sub
+
+    <Fact> Public Sub RemindersOfHearingsAppealsAndPlansShowAtStartAndClear()
+        Run(Sub()
+                Dim today = Date.Today
+                Started(Sub()
+                            AddRow("案件信息", "案件名称", "明天开庭", "开庭时间", today.AddDays(1))
+                            AddRow("案件信息", "案件名称", "后天开庭", "开庭时间", today.AddDays(2))
+                            AddRow("案件信息", "案件名称", "民事判决", "案件类型", "民事", "判决送达时间", today.AddDays(-5))
+                            AddRow("案件信息", "案件名称", "行政裁定", "案件类型", "行政诉讼", "裁定送达时间", today.AddDays(-11))
+                            AddRow("案件信息", "案件名称", "刑事判决", "案件类型", "刑事", "判决送达时间", today.AddDays(-4))
+                            AddRow("案件信息", "案件名称", "刑事裁定", "案件类型", "刑事", "裁定送达时间", today.AddDays(-2))
+                            AddRow("案件进展", "案件ID", 1, "案件进展", "阅卷", "计划开始时间", today.AddDays(1))
+                            AddRow("案件进展", "案件ID", 2, "案件进展", "质证", "计划完成时间", today.AddDays(2))
+                        End Sub)
+                Dim items = Names("提醒", "提醒事项")
+                Assert.Equal({"后天开庭", "明天开庭", "民事判决", "刑事判决", "刑事裁定", "明天开庭", "后天开庭"}, Names("提醒"))
+                Assert.EndsWith("距离上诉截止还有10天!", items(2))
+                Assert.EndsWith("距离上诉截止还有6天!", items(3))
+                Assert.EndsWith("距离上诉截止还有3天!", items(4))
+                Assert.StartsWith("阅卷计划于明天", items(5))
+                Assert.StartsWith("质证计划于后天", items(6))
+                OO_00oOO.Forms("提醒").Close()
+                Assert.Empty(OO_00oOO.DataTables("提醒").DataRows)
+            End Sub)
+    End Sub
 End Class

@@ -93,6 +93,11 @@ Friend Module Ui
     End Sub
 
     ' Reads one value from a database file, by default one of the project folder's.
+    Friend Sub ClickNode(node As TreeNode)
+        Dim click = GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+        click.Invoke(node.TreeView, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
+    End Sub
+
     Friend Function Query(db As String, sql As String) As Object
         Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(Dir, db)), k = c.CreateCommand()
             c.Open()

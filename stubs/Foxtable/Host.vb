@@ -85,7 +85,9 @@ Friend Module Host
     End Function
 
     Friend Sub Fire(method As String, e As Object)
-        If method <> "" AndAlso Not Exited Then Run(method, e)
+        If method = "" OrElse Exited Then Return
+        Run(method, e)
+        For Each t In TableList.Values.Where(Function(x) x.BS.Position >= 0).ToList() : t.BS.ResetBindings(False) : Next
     End Sub
 
     Friend Function Rel(parent As String, child As String) As String

@@ -112,17 +112,20 @@ Public Class Exporter
     End Sub
 End Class
 
-' The setting FOXTABLE_MAIL_PICKUP names a folder where each mail lands as a file instead of going to Host.
+' The setting FOXTABLE_MAIL_PICKUP names a folder where each mail lands at once as a file instead of going to Host.
 Public Class MailSender
     Public Host, Account, Password, From, [To], Title, Content As String
 
     Public Sub SendAsync()
         Dim c As New Net.Mail.SmtpClient(Host) With {.Credentials = New Net.NetworkCredential(Account, Password)}
         Dim pickup = Environment.GetEnvironmentVariable("FOXTABLE_MAIL_PICKUP")
-        If pickup <> "" Then
+        Dim m As New Net.Mail.MailMessage(From, [To], Title, Content)
+        If pickup = "" Then
+            c.SendAsync(m, Nothing)
+        Else
             c.DeliveryMethod = Net.Mail.SmtpDeliveryMethod.SpecifiedPickupDirectory
             c.PickupDirectoryLocation = pickup
+            c.Send(m)
         End If
-        c.SendAsync(New Net.Mail.MailMessage(From, [To], Title, Content), Nothing)
     End Sub
 End Class

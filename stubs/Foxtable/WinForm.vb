@@ -89,13 +89,14 @@ Namespace WinForm
                 CType(c, ComboBox).ComboList = String.Join("|", DataTables(from(0)).T.Rows.Cast(Of Data.DataRow).Select(Function(r) r(from(1))))
             End If
             If Attr(d, "bind") <> "" Then
-                c.DataBindings.Add(If(TypeOf c Is DateTimePicker, "Value", "Text"), Tables(Attr(Head, "source")).BS, Attr(d, "bind"), True, DataSourceUpdateMode.OnPropertyChanged, Date.Now)
+                Dim b = c.DataBindings.Add(If(TypeOf c Is DateTimePicker, "Value", "Text"), Tables(Attr(Head, "source")).BS, Attr(d, "bind"), True, DataSourceUpdateMode.OnPropertyChanged)
+                If TypeOf c Is DateTimePicker Then b.NullValue = Date.Now
             End If
             Dim e As New ControlEventArgs With {.Form = Me}
             If Attr(d, "Click") <> "" Then AddHandler c.Click, Sub() Fire(Attr(d, "Click"), e)
             If Attr(d, "ValueChanged") <> "" Then AddHandler CType(c, DateTimePicker).ValueChanged, Sub() Fire(Attr(d, "ValueChanged"), e)
             If Attr(d, "NodeClick") <> "" Then
-                AddHandler CType(c, TreeView).AfterSelect, Sub(s, a) Fire(Attr(d, "NodeClick"), New TreeViewEventArgs With {.Form = Me, .Node = a.Node})
+                AddHandler CType(c, TreeView).NodeMouseClick, Sub(s, a) Fire(Attr(d, "NodeClick"), New TreeViewEventArgs With {.Form = Me, .Node = a.Node})
             End If
         End Sub
 
