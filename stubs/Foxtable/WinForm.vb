@@ -22,8 +22,9 @@ Namespace WinForm
                 Dim menu As New MenuStrip
                 menu.Items.Add("新增行", Nothing, Sub() Tables(tabs.SelectedTab.Text).AddNew())
                 menu.Items.Add("保存", Nothing, Sub() DataTables(tabs.SelectedTab.Text).Save())
+                Dim list = CType(menu.Items.Add("窗口"), ToolStripMenuItem)
                 For Each d In Defs.Where(Function(x) x(0) = "form")
-                    menu.Items.Add(d(1), Nothing, Sub() Forms(d(1)).Open(Integer.MaxValue, Integer.MaxValue))
+                    list.DropDownItems.Add(d(1), Nothing, Sub() Forms(d(1)).Open(Integer.MaxValue, Integer.MaxValue))
                 Next
                 MyBase.Controls.Add(tabs)
                 MyBase.Controls.Add(menu)
