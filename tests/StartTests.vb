@@ -1,15 +1,6 @@
 Public Class StartTests
     Private Const Key As String = "<ENCRYPTION_KEY>"
 
-    Private Shared Sub Register(name As String, pwd As String, confirm As String)
-        OnModal = Sub(f)
-                      Dim values = {name, "zhang@example.com", "明理律所", pwd, confirm}
-                      For i = 0 To 4 : Ctl("用户注册", "TextBox" & (i + 1)).Text = values(i) : Next
-                      Click("用户注册", "Button1")
-                      If f.Visible Then f.Close()
-                  End Sub
-    End Sub
-
     <Fact> Public Sub UnregisteredStartOpensRegistrationAndClosingItExits()
         Run(Sub()
                 Fresh()

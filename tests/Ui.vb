@@ -68,6 +68,16 @@ Friend Module Ui
         Return Dir
     End Function
 
+    ' Fills and sends 用户注册 when the start shows it.
+    Friend Sub Register(name As String, pwd As String, confirm As String)
+        OnModal = Sub(f)
+                      Dim values = {name, "zhang@example.com", "明理律所", pwd, confirm}
+                      For i = 0 To 4 : Ctl("用户注册", "TextBox" & (i + 1)).Text = values(i) : Next
+                      Click("用户注册", "Button1")
+                      If f.Visible Then f.Close()
+                  End Sub
+    End Sub
+
     ' A fresh project with a user registered on this computer, started into the main window.
     Friend Function Started(Optional seed As Action = Nothing) As Form
         Fresh()

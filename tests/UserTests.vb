@@ -4,11 +4,7 @@ Public Class UserTests
     ' 张三 (pw1) registered through 用户注册, started.
     Private Shared Function Registered() As String
         Dim dir = Fresh()
-        OnModal = Sub(f)
-                      Dim v = {"张三", "zhang@example.com", "明理律所", "pw1", "pw1"}
-                      For i = 0 To 4 : Ctl("用户注册", "TextBox" & (i + 1)).Text = v(i) : Next
-                      Click("用户注册", "Button1")
-                  End Sub
+        Register("张三", "pw1", "pw1")
         Host.Start()
         Host.OpenProject(dir)
         Host.Start()
