@@ -162,11 +162,6 @@ Public Class Table
         If dt IsNot Nothing Then DataSource = dt.T
         If parent Is Nothing Then Return
         AddHandler parent.BS.CurrentChanged, Sub() Apply()
-        AddHandler BS.AddingNew, Sub(s, a)
-                                     Dim r = V.AddNew()
-                                     r(key) = parent.Current("_Identify")
-                                     a.NewObject = r
-                                 End Sub
         Apply()
     End Sub
 
@@ -349,7 +344,7 @@ Public Class BuilderDefs
     Friend ReadOnly L As New List(Of Object()), Exps As New Dictionary(Of String, String)
 
     Public Sub AddDef(name As String, ParamArray args() As Object)
-        L.Add({name}.Concat(args).ToArray())
+        L.Add(New Object() {name}.Concat(args).ToArray())
     End Sub
 
     Public Sub AddExp(name As String, expr As String, ParamArray args() As Object)
@@ -383,7 +378,7 @@ Public Class GroupTableBuilder
 End Class
 
 ' A cross table from SQL: a row per horizontal group, per vertical group a column for each total,
-' a date column grouped by year or by month; row and column totals.
+' a date column grouped by year or by month; row and column totals; "/" divides as real numbers, as in Access.
 Public Class SQlCrossTableBuilder
     Private ReadOnly Name, Src As String, Joins As New List(Of String)
     Public ConnectionName, Filter As String
@@ -409,8 +404,8 @@ Public Class SQlCrossTableBuilder
     Public Function BuildDataSource() As Data.DataTable
         Dim src As New Data.DataTable()
         Using c = Connect(ConnectionName), k = c.CreateCommand()
-            Dim exps = Totals.L.Select(Function(d, i) If(Totals.Exps.ContainsKey(CStr(d(0))), $", {Totals.Exps(CStr(d(0)))} as [__{i}]", ""))
-            k.CommandText = $"select [{Src}].*{String.Concat(exps)} from [{Src}]{String.Concat(Joins)}"
+            Dim exps = Totals.L.Select(Function(d, i) If(Totals.Exps.ContainsKey(CStr(d(0))), $", {Totals.Exps(CStr(d(0))).Replace("/", "*1.0/")} as [__{i}]", ""))
+            k.CommandText = $"select [{Me.Src}].*{String.Concat(exps)} from [{Me.Src}]{String.Concat(Joins)}"
             src.Load(k.ExecuteReader())
         End Using
         Dim rows = src.Select(Filter, $"[{VGroups.L(0)(0)}]")

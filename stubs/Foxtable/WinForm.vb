@@ -42,7 +42,7 @@ Namespace WinForm
             t.Grids.Add(g)
             AddHandler g.DataBindingComplete, Sub() t.Arrange()
             AddHandler g.Disposed, Sub() t.Grids.Remove(g)
-            Dim att = Def("attach", t.DT.T.TableName)
+            Dim att = Def("attach", t.DT?.T.TableName)
             If att IsNot Nothing Then
                 AddHandler g.CellDoubleClick, Sub(s, a)
                                                   If a.RowIndex < 0 OrElse g.Columns(a.ColumnIndex).Name <> att(2) Then Return
