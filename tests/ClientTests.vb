@@ -124,6 +124,8 @@ Public Class ClientTests
                 Assert.Contains("1: 1.5" & vbLf & "2: 0.5" & vbLf & "3: 0", Ctl(Rp, "Chart1").Text)
                 Assert.Contains("诉讼(1.5小时): 90 75%", Ctl(Rp, "Chart2").Text)
                 Assert.Contains("咨询业务(0.5小时): 30 25%", Ctl(Rp, "Chart3").Text)
+                B(Rp, 1)
+                Assert.Equal(2, Ctl(Rp, "Chart2").Text.Split("%"c).Length - 1)
                 For Each n In {2, 3}
                     SavePath = Path.Combine(Host.Folder, n & ".xls")
                     B(Rp, n)

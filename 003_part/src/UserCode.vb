@@ -76,6 +76,7 @@ Public Module UserCode
         chart = CType(e.Form.Controls("Chart2"), WinForm.Chart)
         chart.VisualEffect = True
         chart.ChartType = ChartTypeEnum.Pie
+        chart.SeriesList.Clear()
         For Each typeRow In typeTable.Rows
             series = chart.SeriesList.Add()
             series.Length = 1
@@ -96,6 +97,7 @@ Public Module UserCode
         chart = CType(e.Form.Controls("Chart3"), WinForm.Chart)
         chart.VisualEffect = True
         chart.ChartType = ChartTypeEnum.Pie
+        chart.SeriesList.Clear()
         For Each businessRow In businessTable.Rows
             series = chart.SeriesList.Add()
             series.Length = 1
