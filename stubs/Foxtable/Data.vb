@@ -243,9 +243,13 @@ Public Class Table
     ' Shows the columns in the grids in the order and visibility of Cols.
     Friend Sub Arrange()
         For Each g In Grids
-            For Each c In Cols.L.Where(Function(x) g.Columns.Contains(x.Caption))
-                g.Columns(c.Caption).DisplayIndex = c.Index
-                g.Columns(c.Caption).Visible = c.Shown
+            For Each c In Cols.L.Where(Function(x) g.Columns.Contains(x.Caption)).ToList()
+                Dim col = g.Columns(c.Caption)
+                If col.Index <> c.Index Then
+                    g.Columns.Remove(col)
+                    g.Columns.Insert(c.Index, col)
+                End If
+                col.Visible = c.Shown
             Next
         Next
     End Sub
