@@ -20,7 +20,6 @@ Namespace WinForm
                     tabs.TabPages.Add(tp)
                 Next
                 Dim menu As New MenuStrip
-                menu.Items.Add("新增行", Nothing, Sub() Tables(tabs.SelectedTab.Text).AddNew())
                 menu.Items.Add("保存", Nothing, Sub() DataTables(tabs.SelectedTab.Text).Save())
                 Dim list = CType(menu.Items.Add("窗口"), ToolStripMenuItem)
                 For Each d In Defs.Where(Function(x) x(0) = "form")
@@ -42,6 +41,10 @@ Namespace WinForm
             t.Grids.Add(g)
             AddHandler g.DataBindingComplete, Sub() t.Arrange()
             AddHandler g.Disposed, Sub() t.Grids.Remove(g)
+            ' A double click below the rows adds a row, as the host lets its users do.
+            AddHandler g.MouseDoubleClick, Sub(s, a)
+                                               If g.HitTest(a.X, a.Y).Type = DataGridViewHitTestType.None Then t.AddNew()
+                                           End Sub
             Dim att = Def("attach", t.DT?.T.TableName)
             If att IsNot Nothing Then
                 AddHandler g.CellDoubleClick, Sub(s, a)
