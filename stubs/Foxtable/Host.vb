@@ -87,7 +87,9 @@ Friend Module Host
     Friend Sub Fire(method As String, e As Object)
         If method = "" OrElse Exited Then Return
         Run(method, e)
-        For Each t In TableList.Values.Where(Function(x) x.BS.Position >= 0).ToList() : t.BS.ResetBindings(False) : Next
+        For Each f In Application.OpenForms.OfType(Of WinForm.Form).ToList()
+            For Each b In f.Bindings : b.ReadValue() : Next
+        Next
     End Sub
 
     Friend Function Rel(parent As String, child As String) As String

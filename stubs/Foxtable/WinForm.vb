@@ -4,6 +4,7 @@ Namespace WinForm
     Public Class Form
         Inherits Windows.Forms.Form
         Public DropDownBox As DropDownBox
+        Friend ReadOnly Bindings As New List(Of Binding)
         Private ReadOnly Head As String()
 
         Friend Sub New(name As String)
@@ -95,6 +96,7 @@ Namespace WinForm
             If Attr(d, "bind") <> "" Then
                 Dim b = c.DataBindings.Add(If(TypeOf c Is DateTimePicker, "Value", "Text"), Tables(Attr(Head, "source")).BS, Attr(d, "bind"), True, DataSourceUpdateMode.OnPropertyChanged)
                 If TypeOf c Is DateTimePicker Then b.NullValue = Date.Now
+                Bindings.Add(b)
             End If
             Dim e As New ControlEventArgs With {.Form = Me}
             If Attr(d, "Click") <> "" Then AddHandler c.Click, Sub() Fire(Attr(d, "Click"), e)
@@ -223,7 +225,7 @@ Namespace WinForm
         Private Shown As String
 
         Friend Sub New()
-            Size = New Drawing.Size(300, 160)
+            Size = New Drawing.Size(300, 230)
             Dim idle As EventHandler = Sub()
                                            If Text = Shown Then Return
                                            Shown = Text
