@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ' Runs each test on one UI thread from a fresh copy of project/, and answers the modal boxes it opens.
 Friend Module Ui
     Private ReadOnly Jobs As New Concurrent.BlockingCollection(Of Action)

@@ -1,8 +1,5 @@
 ' Stand-in for the host platform, which is not to be had: it opens a project folder, keeps the tables
 ' in SQLite, loads the parts and runs their handlers on the forms of the project's definition file.
-Imports System.Reflection
-Imports System.Security.Cryptography
-Imports System.Text
 
 Friend Module Host
     Friend Folder As String

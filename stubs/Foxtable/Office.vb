@@ -1,7 +1,5 @@
 ' Stand-in for the host's Excel and mail objects (not the real product): .xls files through NPOI,
 ' mail through System.Net.Mail.
-Imports NPOI.HSSF.UserModel
-Imports NPOI.SS.UserModel
 
 Namespace XLS
     Public Class Book
