@@ -44,8 +44,8 @@ Friend Module Ui
                 Dim dlg = Field(f, "owner")
                 CType(Field(dlg, "fileNameComboBox"), ComboBox).Text = SavePath
                 CType(Field(dlg, "openSaveButton"), Button).PerformClick()
-            ElseIf f.Modal AndAlso OnModal IsNot Nothing Then
-                f.BeginInvoke(OnModal, f)
+            ElseIf f.Modal Then
+                f.BeginInvoke(If(OnModal, Sub(x As Form) x.Close()), f)
                 OnModal = Nothing
             End If
         Next
