@@ -152,7 +152,8 @@ End Class
 ' A view of a data table as a grid shows it; a Parent.Child table follows the parent's current row.
 Public Class Table
     Friend DT As DataTable, V As Data.DataView
-    Friend ReadOnly BS As New BindingSource, Grids As New List(Of DataGridView), Sticky As New List(Of Object)
+    Friend ReadOnly BS As New BindingSource, Grids As New List(Of DataGridView)
+    Private ReadOnly Sticky As New List(Of Object)
     Private ReadOnly Parent As Table, Key As String
     Private F As String = ""
     Public ReadOnly Cols As New ColCollection
@@ -340,7 +341,7 @@ Public Class DataTableBuilder
     End Sub
 
     Public Sub Build(Optional x As Boolean = True)
-        Register(T)
+        Register(New DataTable(T, Nothing))
     End Sub
 End Class
 
@@ -377,7 +378,7 @@ Public Class GroupTableBuilder
             For Each g In gs : nr(g) = grp.First()(g) : Next
             For Each c In ts : nr(c) = grp.Sum(Function(r) If(r.IsNull(c), 0, CDbl(r(c)))) : Next
         Next
-        Register(t)
+        Register(New DataTable(t, Nothing))
     End Sub
 End Class
 

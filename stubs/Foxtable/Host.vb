@@ -43,9 +43,9 @@ Friend Module Host
             If Not File.Exists(db) Then RunScript(db, Path.Combine(Folder, d(1) & ".sql"))
             If d.Contains("tables") Then
                 For Each n In New Connection(d(1)).GetTableNames()
-                    DataTableList(n) = New DataTable(New Data.DataTable(n), d(1))
-                    DataTableList(n).Load()
-                    TableList(n) = New Table(DataTableList(n))
+                    Dim t As New DataTable(New Data.DataTable(n), d(1))
+                    t.Load()
+                    Register(t)
                 Next
             End If
         Next
@@ -93,9 +93,9 @@ Friend Module Host
         Return Def("relation", parent, child)(3)
     End Function
 
-    Friend Sub Register(t As Data.DataTable)
-        DataTableList(t.TableName) = New DataTable(t, Nothing)
-        TableList(t.TableName) = New Table(DataTableList(t.TableName))
+    Friend Sub Register(t As DataTable)
+        DataTableList(t.T.TableName) = t
+        TableList(t.T.TableName) = New Table(t)
     End Sub
 
     ' Attaches a file to a row's attachment column: the project event names the sub-folder.
@@ -244,9 +244,10 @@ Public Class ConnectionList
 
     ' False where no setting maps the server to this machine.
     Public Function TryConnect(connStr As String) As Boolean
-        If ServerDb() = "" Then Return False
+        Dim db = ServerDb()
+        If db = "" Then Return False
         Try
-            Using c As New SqliteConnection("Data Source=" & ServerDb()) : c.Open() : End Using
+            Using c As New SqliteConnection("Data Source=" & db) : c.Open() : End Using
             Return True
         Catch
             Return False
