@@ -126,6 +126,7 @@ Public Class ClientTests
                 Assert.Contains("咨询业务(0.5小时): 30 25%", Ctl(Rp, "Chart3").Text)
                 B(Rp, 1)
                 Assert.Equal(2, Ctl(Rp, "Chart2").Text.Split("%"c).Length - 1)
+                Assert.Equal(7, CType(Forms(Rp), Form).Controls(0).Controls.OfType(Of DataGridView)().First().Columns.Count)
                 For Each n In {2, 3}
                     SavePath = Path.Combine(Host.Folder, n & ".xls")
                     B(Rp, n)

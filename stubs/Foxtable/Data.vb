@@ -172,6 +172,10 @@ Public Class Table
             DT = If(TryCast(t.ExtendedProperties("fox"), DataTable), New DataTable(t, Nothing))
             V = New Data.DataView(t)
             BS.DataSource = V
+            For Each g In Grids ' Mono's grid keeps its old columns otherwise
+                g.DataSource = Nothing
+                g.DataSource = BS
+            Next
             Cols.L.Clear()
             For Each c As Data.DataColumn In t.Columns : Cols.L.Add(New Col(Me, c.ColumnName)) : Next
         End Set
