@@ -144,6 +144,7 @@ Public Class CaseTests
                 AddRow("案件信息", "案件名称", "丙", "受理日期", #2024-06-01#, "标的额", 9, "代理费", 9, "扣除税费", 9)
                 OO_00oOO.Forms("案件统计").Open(Integer.MaxValue, Integer.MaxValue)
                 Assert.Equal(11, Ctl("案件统计", "ComboBox1").Items.Count)
+                Press("案件统计", "Button1", "请选择年度!")
                 Ctl("案件统计", "ComboBox1").Text = "2025"
                 Click("案件统计", "Button1")
                 Dim labels = Enumerable.Range(7, 5).Select(Function(i) CStr(Ctl("案件统计", "Label" & i).Text))

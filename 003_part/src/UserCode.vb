@@ -39,7 +39,7 @@ Public Module UserCode
         retainerFee = OO_00oOO.Tables("顾问单位").Current("顾问费")
         charges = OO_00oOO.Tables("顾问单位.工作记录").Compute("Sum(收费金额)", "开始时间>='" & startDate & "' and 开始时间<='" & endDate & "'")
         e.Form.Controls("Label5").text = "总费用:" & (retainerFee + charges) & "元"
-        hourlyFee = OO_00oOO.Round2((retainerFee + charges) / totalHours, 1)
+        If totalHours > 0 Then hourlyFee = OO_00oOO.Round2((retainerFee + charges) / totalHours, 1)
         e.Form.Controls("Label6").text = "工时费:" & hourlyFee & "元/小时"
 
         dtb = New DataTableBuilder("统计")
@@ -321,7 +321,7 @@ Public Module UserCode
     End Sub
 
     Public Sub Ag1ayGqGRjSd9c5KA(ByVal e As Foxtable.FormEventArgs)
-        For Each r As DataRow In OO_00oOO.DataTables("提醒").DataRows
+        For Each r As DataRow In OO_00oOO.DataTables("提醒").DataRows.ToArray()
             r.Delete()
         Next
 
@@ -461,7 +461,7 @@ Public Module UserCode
     End Sub
 
     Public Sub AK9y9MRNtEKCchFZn(ByVal e As Foxtable.ControlEventArgs)
-        Dim t1 As String = e.Form.Controls("TextBox1").text
+        Dim t1 As String = Replace(e.Form.Controls("TextBox1").text, "'", "''")
         Dim t2 As String = e.Form.Controls("ComboBox1").text
         Dim filter1 As String = ""
         If t1 <> "" Then
@@ -621,6 +621,10 @@ Public Module UserCode
         Dim dt As DataTable = OO_00oOO.DataTables("案件信息")
         Dim agentFee, taxFee As Double
         Dim yearText As String = e.Form.Controls("ComboBox1").text
+        If yearText = "" Then
+            MessageBox.Show("请选择年度!")
+            Return
+        End If
         startDate = New Date(CInt(yearText), 1, 1)
         endDate = New Date(CInt(yearText), 12, 31)
         caseCount = dt.Compute("Count(案件名称)", "受理日期>=#" & startDate & "# and 受理日期<=#" & endDate & "#")
@@ -1058,12 +1062,12 @@ Public Module UserCode
 
     Public Sub AEvuitJV7ScxfFAP1(ByVal e As Foxtable.ControlEventArgs)
         Dim caseNo, causeCategory As String
-        Dim caseName As String = e.Form.Controls("TextBox11").text
-        caseNo = e.Form.Controls("TextBox14").text
+        Dim caseName As String = Replace(e.Form.Controls("TextBox11").text, "'", "''")
+        caseNo = Replace(e.Form.Controls("TextBox14").text, "'", "''")
         Dim filterStr As String
         Dim yearText As String = e.Form.Controls("ComboBox1").text
-        causeCategory = e.Form.Controls("DropBox1").text
-        Dim ext1 As String = e.Form.Controls("ComboBox2").text
+        causeCategory = Replace(e.Form.Controls("DropBox1").text, "'", "''")
+        Dim ext1 As String = Replace(e.Form.Controls("ComboBox2").text, "'", "''")
         If caseName <> "" Then
             filterStr = filterStr & "and [案件名称] Like '%" & caseName & "%' "
         End If
