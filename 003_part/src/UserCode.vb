@@ -12,9 +12,9 @@ Public Module UserCode
 
     Public Sub A39E1YebbBFyOO8i9(ByVal e As Foxtable.ControlEventArgs)
         Dim typeBuilder As GroupTableBuilder
-        Dim typeCrossBuilder As SQlCrossTableBuilder
+        Dim typeCrossBuilder As SQLCrossTableBuilder
         Dim businessBuilder As GroupTableBuilder
-        Dim businessCrossBuilder As SQlCrossTableBuilder
+        Dim businessCrossBuilder As SQLCrossTableBuilder
         Dim chart As WinForm.Chart
         Dim startDate As Date = e.Form.Controls("DateTimePicker1").value
         Dim endDate As Date = e.Form.Controls("DateTimePicker2").value
@@ -108,7 +108,7 @@ Public Module UserCode
         chart.LegendVisible = True
         chart.LegendCompass = CompassEnum.East
 
-        typeCrossBuilder = New SQlCrossTableBuilder("统计表2", "工作记录")
+        typeCrossBuilder = New SQLCrossTableBuilder("统计表2", "工作记录")
         typeCrossBuilder.ConnectionName = "lawyer"
         typeCrossBuilder.AddTable("工作记录", "单位ID", "顾问单位", "_Identify", JoinModeEnum.Inner)
         typeCrossBuilder.HGroups.AddDef("事务类型")
@@ -121,7 +121,7 @@ Public Module UserCode
         typeCrossBuilder.Filter = "单位ID=" & CStr(OO_00oOO.Tables("顾问单位").Current("_Identify")) & " and 开始时间>=#" & startDate & "# and 开始时间<=#" & endDate & "#"
         OO_00oOO.Tables("顾问报表_Table1").DataSource = typeCrossBuilder.BuildDataSource()
 
-        businessCrossBuilder = New SQlCrossTableBuilder("统计表4", "工作记录")
+        businessCrossBuilder = New SQLCrossTableBuilder("统计表4", "工作记录")
         businessCrossBuilder.ConnectionName = "lawyer"
         businessCrossBuilder.AddTable("工作记录", "单位ID", "顾问单位", "_Identify", JoinModeEnum.Inner)
         businessCrossBuilder.HGroups.AddDef("业务类型")
@@ -246,11 +246,11 @@ Public Module UserCode
         Dim tc As Table
         Dim jd As DataTable
         tx = OO_00oOO.DataTables("案件信息")
-        jd = OO_00oOO.Datatables("案件进展")
+        jd = OO_00oOO.DataTables("案件进展")
         tc = OO_00oOO.Tables("提醒")
-        Dim rs As list(Of DataRow) = tx.Select("[开庭时间] ='" & System.DateTime.Today.AddDays(2) & "'")
+        Dim rs As List(Of DataRow) = tx.Select("[开庭时间] ='" & System.DateTime.Today.AddDays(2) & "'")
         For Each r In rs
-            tc.Addnew()
+            tc.AddNew()
             tc.Current("案件名称") = r("案件名称")
             tc.Current("提醒事项") = "于后天" & r("开庭时间") & "开庭,请提前准备!"
 
@@ -258,7 +258,7 @@ Public Module UserCode
         Next
         rs = tx.Select("[开庭时间] ='" & System.DateTime.Today.AddDays(1) & "'")
         For Each r In rs
-            tc.Addnew()
+            tc.AddNew()
             tc.Current("案件名称") = r("案件名称")
             tc.Current("提醒事项") = "于明天" & r("开庭时间") & "开庭,请提前准备!"
 
@@ -266,13 +266,13 @@ Public Module UserCode
         Next
         rs = tx.Select("([案件类型]='民事' Or [案件类型]='行政诉讼') and [判决送达时间]>='" & System.DateTime.Today.AddDays(-15) & "'")
         Dim r1, r2 As DataRow
-        Dim ts As timespan
+        Dim ts As TimeSpan
         Dim tsDay As Integer
         Dim tsDay1 As Integer
         Dim tsDay2 As Integer
         Dim tsDay3 As Integer
         For Each r In rs
-            tc.Addnew
+            tc.AddNew()
             tc.Current("案件名称") = r("案件名称")
             ts = System.DateTime.Today - CDate(r("判决送达时间"))
             tsDay = 15 - ts.Days
@@ -280,7 +280,7 @@ Public Module UserCode
         Next
         rs = tx.Select("([案件类型]='民事' Or [案件类型]='行政诉讼') and [裁定送达时间]>='" & System.DateTime.Today.AddDays(-10) & "'")
         For Each r In rs
-            tc.Addnew
+            tc.AddNew()
             tc.Current("案件名称") = r("案件名称")
             ts = System.DateTime.Today - CDate(r("裁定送达时间"))
             tsDay1 = 10 - ts.Days
@@ -288,7 +288,7 @@ Public Module UserCode
         Next
         rs = tx.Select("[案件类型]='刑事' and [判决送达时间]>='" & System.DateTime.Today.AddDays(-10) & "'")
         For Each r In rs
-            tc.Addnew
+            tc.AddNew()
             tc.Current("案件名称") = r("案件名称")
             ts = System.DateTime.Today - CDate(r("判决送达时间"))
             tsDay2 = 10 - ts.Days
@@ -296,7 +296,7 @@ Public Module UserCode
         Next
         rs = tx.Select("[案件类型]='刑事' and [裁定送达时间]>='" & System.DateTime.Today.AddDays(-5) & "'")
         For Each r In rs
-            tc.Addnew
+            tc.AddNew()
             tc.Current("案件名称") = r("案件名称")
             ts = System.DateTime.Today - CDate(r("裁定送达时间"))
             tsDay3 = 5 - ts.Days
@@ -304,7 +304,7 @@ Public Module UserCode
         Next
         rs = jd.Select("[计划开始时间]='" & System.DateTime.Today.AddDays(1) & "'")
         For Each r In rs
-            tc.Addnew
+            tc.AddNew()
             r1 = r.GetParentRow("案件信息")
             tc.Current("案件名称") = r1("案件名称")
             tc.Current("提醒事项")= r("案件进展") & "计划于明天" & r("计划开始时间") & "开始,请提前准备!"
@@ -312,7 +312,7 @@ Public Module UserCode
         Next
         rs = jd.Select("[计划完成时间]='" & System.DateTime.Today.AddDays(2) & "'")
         For Each r In rs
-            tc.Addnew
+            tc.AddNew()
             r2 = r.GetParentRow("案件信息")
             tc.Current("案件名称") = r2("案件名称")
             tc.Current("提醒事项")= r("案件进展") & "计划于后天" & r("计划完成时间") & "结束,请尽快完成工作!"
@@ -930,7 +930,7 @@ Public Module UserCode
         OO_00oOO.Tables("工作流程模板").Current.Save()
 
         OO_00oOO.DataTables("模板明细").Save()
-        e.Form.Close
+        e.Form.Close()
     End Sub
 
     Public Sub AdegQmKWEsRiQICua(ByVal e As Foxtable.ControlEventArgs)

@@ -388,7 +388,7 @@ End Class
 
 ' A cross table from SQL: a row per horizontal group, per vertical group a column for each total,
 ' a date column grouped by year or by month; row and column totals; "/" divides as real numbers, as in Access.
-Public Class SQlCrossTableBuilder
+Public Class SQLCrossTableBuilder
     Private ReadOnly Name, Src As String, Joins As New List(Of String)
     Public ConnectionName, Filter As String
     Public HorizontalTotal, VerticalTotal As Boolean
