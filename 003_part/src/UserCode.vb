@@ -56,7 +56,7 @@ Public Module UserCode
             dr("工作时长") = OO_00oOO.Tables("顾问单位.工作记录").Compute("Sum(工作时长)", "开始时间>='" & monthStart & "' and 开始时间<='" & monthEnd & "'")
             dr("工作时长") = OO_00oOO.Round2(dr("工作时长") / 60, 1)
         Next
-        chart = CType(e.Form.Controls("Chart1"), WinForm.Chart)
+        chart = e.Form.Controls("Chart1")
         chart.VisualEffect = True
         chart.HeaderText = "每月工作时长(小时)"
         chart.DataSource = "统计"
@@ -69,11 +69,11 @@ Public Module UserCode
         typeBuilder = New GroupTableBuilder("统计表1", OO_00oOO.DataTables("工作记录"))
         typeBuilder.Groups.AddDef("事务类型")
         typeBuilder.Totals.AddDef("工作时长", False)
-        typeBuilder.Filter = "单位ID=" & CStr(OO_00oOO.Tables("顾问单位").Current("_Identify")) & " and 开始时间>='" & startDate & "' and 开始时间<='" & endDate & "'"
+        typeBuilder.Filter = "单位ID=" & OO_00oOO.Tables("顾问单位").Current("_Identify") & " and 开始时间>='" & startDate & "' and 开始时间<='" & endDate & "'"
         typeBuilder.Build()
         typeTable = OO_00oOO.Tables("统计表1")
         typeTotal = typeTable.Compute("Sum(工作时长)")
-        chart = CType(e.Form.Controls("Chart2"), WinForm.Chart)
+        chart = e.Form.Controls("Chart2")
         chart.VisualEffect = True
         chart.ChartType = ChartTypeEnum.Pie
         chart.SeriesList.Clear()
@@ -90,11 +90,11 @@ Public Module UserCode
         businessBuilder = New GroupTableBuilder("统计表3", OO_00oOO.DataTables("工作记录"))
         businessBuilder.Groups.AddDef("业务类型")
         businessBuilder.Totals.AddDef("工作时长", False)
-        businessBuilder.Filter = "单位ID=" & CStr(OO_00oOO.Tables("顾问单位").Current("_Identify")) & " and 开始时间>='" & startDate & "' and 开始时间<='" & endDate & "'"
+        businessBuilder.Filter = "单位ID=" & OO_00oOO.Tables("顾问单位").Current("_Identify") & " and 开始时间>='" & startDate & "' and 开始时间<='" & endDate & "'"
         businessBuilder.Build()
         businessTable = OO_00oOO.Tables("统计表3")
         businessTotal = businessTable.Compute("Sum(工作时长)")
-        chart = CType(e.Form.Controls("Chart3"), WinForm.Chart)
+        chart = e.Form.Controls("Chart3")
         chart.VisualEffect = True
         chart.ChartType = ChartTypeEnum.Pie
         chart.SeriesList.Clear()
@@ -118,7 +118,7 @@ Public Module UserCode
         typeCrossBuilder.Totals.AddExp("工作时长", "Round([工作时长]/60,1)", False)
         typeCrossBuilder.HorizontalTotal = True
         typeCrossBuilder.VerticalTotal = True
-        typeCrossBuilder.Filter = "单位ID=" & CStr(OO_00oOO.Tables("顾问单位").Current("_Identify")) & " and 开始时间>=#" & startDate & "# and 开始时间<=#" & endDate & "#"
+        typeCrossBuilder.Filter = "单位ID=" & OO_00oOO.Tables("顾问单位").Current("_Identify") & " and 开始时间>=#" & startDate & "# and 开始时间<=#" & endDate & "#"
         OO_00oOO.Tables("顾问报表_Table1").DataSource = typeCrossBuilder.BuildDataSource()
 
         businessCrossBuilder = New SQLCrossTableBuilder("统计表4", "工作记录")
@@ -131,7 +131,7 @@ Public Module UserCode
         businessCrossBuilder.Totals.AddExp("工作时长", "Round([工作时长]/60,1)", False)
         businessCrossBuilder.HorizontalTotal = True
         businessCrossBuilder.VerticalTotal = True
-        businessCrossBuilder.Filter = "单位ID=" & CStr(OO_00oOO.Tables("顾问单位").Current("_Identify")) & " and 开始时间>=#" & startDate & "# and 开始时间<=#" & endDate & "#"
+        businessCrossBuilder.Filter = "单位ID=" & OO_00oOO.Tables("顾问单位").Current("_Identify") & " and 开始时间>=#" & startDate & "# and 开始时间<=#" & endDate & "#"
         OO_00oOO.Tables("顾问报表_Table2").DataSource = businessCrossBuilder.BuildDataSource()
     End Sub
 
@@ -680,7 +680,7 @@ Public Module UserCode
 
     Public Sub Aw1oXRZCNjrRaPJhM(ByVal e As Foxtable.FormEventArgs)
         Dim td As WinForm.TreeView
-        td = CType(e.Form.Controls("TreeView1"), WinForm.TreeView)
+        td = e.Form.Controls("TreeView1")
         td.BuildTree("法规库分类", "上级|名称", "", "")
         td.Nodes.Insert("显示所有行", 0)
         OO_00oOO.Tables("案例法规库").Filter = "[_Identify] is null"
@@ -737,7 +737,7 @@ Public Module UserCode
     End Sub
 
     Public Sub AVfvtwT6qaxpQCO0f(ByVal e As Foxtable.FormEventArgs)
-        Dim td As WinForm.TreeView = CType(e.Form.Controls("TreeView1"), WinForm.TreeView)
+        Dim td As WinForm.TreeView = e.Form.Controls("TreeView1")
         td.BuildTree("案由分类", "一级|二级|三级|四级", "", "")
     End Sub
 
@@ -875,7 +875,7 @@ Public Module UserCode
     End Sub
 
     Public Sub A51ViZs0SqzwhW0Kz(ByVal e As Foxtable.FormEventArgs)
-        Dim td As WinForm.TreeView = CType(e.Form.Controls("TreeView1"), WinForm.TreeView)
+        Dim td As WinForm.TreeView = e.Form.Controls("TreeView1")
         td.BuildTree("案由分类", "一级|二级|三级|四级", "", "")
     End Sub
 
@@ -970,7 +970,7 @@ Public Module UserCode
     End Sub
 
     Public Sub AIAghwIKCTxyvAsLM(ByVal e As Foxtable.FormEventArgs)
-        Dim td As WinForm.TreeView = CType(e.Form.Controls("TreeView1"), WinForm.TreeView)
+        Dim td As WinForm.TreeView = e.Form.Controls("TreeView1")
         td.BuildTree("法规库分类", "上级|名称", "", "")
     End Sub
 
