@@ -21,18 +21,18 @@ Public Module UserCode
         If updateflag = "1" Then
             Dim db As New ADOXBuilder("lawyer")
             db.Open()
-            Dim t1 As ADOXTable = db.Tables("案件信息")
+            Dim caseTable As ADOXTable = db.Tables("案件信息")
             ' All five case columns are added as one batch, keyed on 案由分类 alone. If that column
             ' exists, the whole batch is skipped.
             If Not DataTables("案件信息").DataCols.Contains("案由分类") Then
-                t1.AddColumn("案由分类", ADOXType.varchar, 50)
-                t1.AddColumn("案号", ADOXType.varchar, 50)
-                t1.AddColumn("扩展1", ADOXType.varchar, 20)
-                t1.AddColumn("扩展2", ADOXType.varchar, 20)
-                t1.AddColumn("扩展3", ADOXType.varchar, 20)
+                caseTable.AddColumn("案由分类", ADOXType.varchar, 50)
+                caseTable.AddColumn("案号", ADOXType.varchar, 50)
+                caseTable.AddColumn("扩展1", ADOXType.varchar, 20)
+                caseTable.AddColumn("扩展2", ADOXType.varchar, 20)
+                caseTable.AddColumn("扩展3", ADOXType.varchar, 20)
             End If
 
-            t1 = Nothing
+            caseTable = Nothing
 
             ' The table list is read once, before any table is created, so tables added below
             ' never appear in it.

@@ -205,10 +205,7 @@ Public Module UserCode
 
     Public Sub AbfNlTVFXYYuWyVr1(ByVal e As Foxtable.ControlEventArgs)
         If OO_00oOO.Tables("案件信息.案例法规库").Current("主题") = "" Then
-            Dim r As Row
-
-            r = OO_00oOO.Tables("案件信息.案例法规库").Current
-            r.Reject()
+            OO_00oOO.Tables("案件信息.案例法规库").Current.Reject()
         End If
 
 
@@ -241,81 +238,75 @@ Public Module UserCode
     End Sub
 
     Public Sub Ayn99jwcjSYE5Mv9N(ByVal e As Foxtable.FormEventArgs)
-        Dim tx As DataTable
+        Dim caseTable As DataTable
         Dim r As DataRow
-        Dim tc As Table
-        Dim jd As DataTable
-        tx = OO_00oOO.DataTables("案件信息")
-        jd = OO_00oOO.DataTables("案件进展")
-        tc = OO_00oOO.Tables("提醒")
-        Dim rs As List(Of DataRow) = tx.Select("[开庭时间] ='" & System.DateTime.Today.AddDays(2) & "'")
+        Dim reminderTable As Table
+        Dim progressTable As DataTable
+        caseTable = OO_00oOO.DataTables("案件信息")
+        progressTable = OO_00oOO.DataTables("案件进展")
+        reminderTable = OO_00oOO.Tables("提醒")
+        Dim rs As List(Of DataRow) = caseTable.Select("[开庭时间] ='" & System.DateTime.Today.AddDays(2) & "'")
         For Each r In rs
-            tc.AddNew()
-            tc.Current("案件名称") = r("案件名称")
-            tc.Current("提醒事项") = "于后天" & r("开庭时间") & "开庭,请提前准备!"
+            reminderTable.AddNew()
+            reminderTable.Current("案件名称") = r("案件名称")
+            reminderTable.Current("提醒事项") = "于后天" & r("开庭时间") & "开庭,请提前准备!"
 
 
         Next
-        rs = tx.Select("[开庭时间] ='" & System.DateTime.Today.AddDays(1) & "'")
+        rs = caseTable.Select("[开庭时间] ='" & System.DateTime.Today.AddDays(1) & "'")
         For Each r In rs
-            tc.AddNew()
-            tc.Current("案件名称") = r("案件名称")
-            tc.Current("提醒事项") = "于明天" & r("开庭时间") & "开庭,请提前准备!"
+            reminderTable.AddNew()
+            reminderTable.Current("案件名称") = r("案件名称")
+            reminderTable.Current("提醒事项") = "于明天" & r("开庭时间") & "开庭,请提前准备!"
 
 
         Next
-        rs = tx.Select("([案件类型]='民事' Or [案件类型]='行政诉讼') and [判决送达时间]>='" & System.DateTime.Today.AddDays(-15) & "'")
-        Dim r1, r2 As DataRow
+        rs = caseTable.Select("([案件类型]='民事' Or [案件类型]='行政诉讼') and [判决送达时间]>='" & System.DateTime.Today.AddDays(-15) & "'")
         Dim ts As TimeSpan
-        Dim tsDay As Integer
-        Dim tsDay1 As Integer
-        Dim tsDay2 As Integer
-        Dim tsDay3 As Integer
+        Dim daysLeft As Integer
         For Each r In rs
-            tc.AddNew()
-            tc.Current("案件名称") = r("案件名称")
+            reminderTable.AddNew()
+            reminderTable.Current("案件名称") = r("案件名称")
             ts = System.DateTime.Today - CDate(r("判决送达时间"))
-            tsDay = 15 - ts.Days
-            tc.Current("提醒事项")="判决送达日:" & r("判决送达时间") & ",距离上诉截止还有" & tsDay & "天!"
+            daysLeft = 15 - ts.Days
+            reminderTable.Current("提醒事项")="判决送达日:" & r("判决送达时间") & ",距离上诉截止还有" & daysLeft & "天!"
         Next
-        rs = tx.Select("([案件类型]='民事' Or [案件类型]='行政诉讼') and [裁定送达时间]>='" & System.DateTime.Today.AddDays(-10) & "'")
+        rs = caseTable.Select("([案件类型]='民事' Or [案件类型]='行政诉讼') and [裁定送达时间]>='" & System.DateTime.Today.AddDays(-10) & "'")
         For Each r In rs
-            tc.AddNew()
-            tc.Current("案件名称") = r("案件名称")
+            reminderTable.AddNew()
+            reminderTable.Current("案件名称") = r("案件名称")
             ts = System.DateTime.Today - CDate(r("裁定送达时间"))
-            tsDay1 = 10 - ts.Days
-            tc.Current("提醒事项")="判决送达日:" & r("裁定送达时间") & ",距离上诉截止还有" & tsDay1 & "天!"
+            daysLeft = 10 - ts.Days
+            reminderTable.Current("提醒事项")="判决送达日:" & r("裁定送达时间") & ",距离上诉截止还有" & daysLeft & "天!"
         Next
-        rs = tx.Select("[案件类型]='刑事' and [判决送达时间]>='" & System.DateTime.Today.AddDays(-10) & "'")
+        rs = caseTable.Select("[案件类型]='刑事' and [判决送达时间]>='" & System.DateTime.Today.AddDays(-10) & "'")
         For Each r In rs
-            tc.AddNew()
-            tc.Current("案件名称") = r("案件名称")
+            reminderTable.AddNew()
+            reminderTable.Current("案件名称") = r("案件名称")
             ts = System.DateTime.Today - CDate(r("判决送达时间"))
-            tsDay2 = 10 - ts.Days
-            tc.Current("提醒事项")="判决送达日:" & r("判决送达时间") & ",距离上诉截止还有" & tsDay2 & "天!"
+            daysLeft = 10 - ts.Days
+            reminderTable.Current("提醒事项")="判决送达日:" & r("判决送达时间") & ",距离上诉截止还有" & daysLeft & "天!"
         Next
-        rs = tx.Select("[案件类型]='刑事' and [裁定送达时间]>='" & System.DateTime.Today.AddDays(-5) & "'")
+        rs = caseTable.Select("[案件类型]='刑事' and [裁定送达时间]>='" & System.DateTime.Today.AddDays(-5) & "'")
         For Each r In rs
-            tc.AddNew()
-            tc.Current("案件名称") = r("案件名称")
+            reminderTable.AddNew()
+            reminderTable.Current("案件名称") = r("案件名称")
             ts = System.DateTime.Today - CDate(r("裁定送达时间"))
-            tsDay3 = 5 - ts.Days
-            tc.Current("提醒事项")="判决送达日:" & r("裁定送达时间") & ",距离上诉截止还有" & tsDay3 & "天!"
+            daysLeft = 5 - ts.Days
+            reminderTable.Current("提醒事项")="判决送达日:" & r("裁定送达时间") & ",距离上诉截止还有" & daysLeft & "天!"
         Next
-        rs = jd.Select("[计划开始时间]='" & System.DateTime.Today.AddDays(1) & "'")
+        rs = progressTable.Select("[计划开始时间]='" & System.DateTime.Today.AddDays(1) & "'")
         For Each r In rs
-            tc.AddNew()
-            r1 = r.GetParentRow("案件信息")
-            tc.Current("案件名称") = r1("案件名称")
-            tc.Current("提醒事项")= r("案件进展") & "计划于明天" & r("计划开始时间") & "开始,请提前准备!"
+            reminderTable.AddNew()
+            reminderTable.Current("案件名称") = r.GetParentRow("案件信息")("案件名称")
+            reminderTable.Current("提醒事项")= r("案件进展") & "计划于明天" & r("计划开始时间") & "开始,请提前准备!"
 
         Next
-        rs = jd.Select("[计划完成时间]='" & System.DateTime.Today.AddDays(2) & "'")
+        rs = progressTable.Select("[计划完成时间]='" & System.DateTime.Today.AddDays(2) & "'")
         For Each r In rs
-            tc.AddNew()
-            r2 = r.GetParentRow("案件信息")
-            tc.Current("案件名称") = r2("案件名称")
-            tc.Current("提醒事项")= r("案件进展") & "计划于后天" & r("计划完成时间") & "结束,请尽快完成工作!"
+            reminderTable.AddNew()
+            reminderTable.Current("案件名称") = r.GetParentRow("案件信息")("案件名称")
+            reminderTable.Current("提醒事项")= r("案件进展") & "计划于后天" & r("计划完成时间") & "结束,请尽快完成工作!"
 
         Next
     End Sub
@@ -393,10 +384,10 @@ Public Module UserCode
     End Sub
 
     Public Sub AkSxf7NFdG0nP7uIK(ByVal e As Foxtable.ControlEventArgs)
-        Dim s As String = e.Form.Controls("TextBox1").text
+        Dim companyName As String = e.Form.Controls("TextBox1").text
         Dim filterStr As String
-        If s <> "" Then
-            filterStr = "单位名称 like '%" & Replace(s, "'", "''") & "%'"
+        If companyName <> "" Then
+            filterStr = "单位名称 like '%" & Replace(companyName, "'", "''") & "%'"
         End If
         OO_00oOO.DataTables("顾问单位").LoadFilter = filterStr
         OO_00oOO.DataTables("顾问单位").Load(True, Nothing)
@@ -461,19 +452,19 @@ Public Module UserCode
     End Sub
 
     Public Sub AK9y9MRNtEKCchFZn(ByVal e As Foxtable.ControlEventArgs)
-        Dim t1 As String = Replace(e.Form.Controls("TextBox1").text, "'", "''")
-        Dim t2 As String = e.Form.Controls("ComboBox1").text
-        Dim filter1 As String = ""
-        If t1 <> "" Then
-            filter1 = "[主题] like '%" & t1 & "%' or [关键词1] Like '%" & t1 & "%' or [关键词2] like '%" & t1 & "%' or [关键词3] like '%" & t1 & "%'"
+        Dim keyword As String = Replace(e.Form.Controls("TextBox1").text, "'", "''")
+        Dim typeText As String = e.Form.Controls("ComboBox1").text
+        Dim filterStr As String = ""
+        If keyword <> "" Then
+            filterStr = "[主题] like '%" & keyword & "%' or [关键词1] Like '%" & keyword & "%' or [关键词2] like '%" & keyword & "%' or [关键词3] like '%" & keyword & "%'"
 
         End If
-        If Not t2 = "" And Not t1 = "" Then
-            filter1 = "(" & filter1 & ") and [类型] = '" & t2 & "'"
-        ElseIf t1 = "" And Not t2 = "" Then
-            filter1 = "[类型] = '" & t2 & "'"
+        If Not typeText = "" And Not keyword = "" Then
+            filterStr = "(" & filterStr & ") and [类型] = '" & typeText & "'"
+        ElseIf keyword = "" And Not typeText = "" Then
+            filterStr = "[类型] = '" & typeText & "'"
         End If
-        OO_00oOO.Tables("案例法规库").Filter = filter1
+        OO_00oOO.Tables("案例法规库").Filter = filterStr
     End Sub
 
     Public Sub AHwj3JBYR2djxTYDd(ByVal e As Foxtable.ControlEventArgs)
@@ -509,14 +500,14 @@ Public Module UserCode
 
     Public Sub As9lS9dnfOly3zj8R(ByVal e As Foxtable.FormEventArgs)
         OO_00oOO.Tables("案件信息").Sort = "受理日期 DESC"
-        Dim Table2 As Table = OO_00oOO.Tables("案件信息_Table2")
-        Table2.Cols("计划开始时间").Move(1)
-        Table2.Cols("计划完成时间").Move(2)
+        Dim progressTable As Table = OO_00oOO.Tables("案件信息_Table2")
+        progressTable.Cols("计划开始时间").Move(1)
+        progressTable.Cols("计划完成时间").Move(2)
         With OO_00oOO.Tables("案件信息")
             If .Current Is Nothing Then
-                Table2.Filter = "False"
+                progressTable.Filter = "False"
             Else
-                Table2.Filter = "案件ID = " & .Current("_Identify")
+                progressTable.Filter = "案件ID = " & .Current("_Identify")
             End If
         End With
         If OO_00oOO.Functions.Execute("checkreg") = "0" Then
@@ -679,10 +670,10 @@ Public Module UserCode
     End Sub
 
     Public Sub Aw1oXRZCNjrRaPJhM(ByVal e As Foxtable.FormEventArgs)
-        Dim td As WinForm.TreeView
-        td = e.Form.Controls("TreeView1")
-        td.BuildTree("法规库分类", "上级|名称", "", "")
-        td.Nodes.Insert("显示所有行", 0)
+        Dim tree As WinForm.TreeView
+        tree = e.Form.Controls("TreeView1")
+        tree.BuildTree("法规库分类", "上级|名称", "", "")
+        tree.Nodes.Insert("显示所有行", 0)
         OO_00oOO.Tables("案例法规库").Filter = "[_Identify] is null"
         If OO_00oOO.Functions.Execute("checkreg") = "0" Then
             MessageBox.Show("此功能注册后才可使用!")
@@ -737,8 +728,8 @@ Public Module UserCode
     End Sub
 
     Public Sub AVfvtwT6qaxpQCO0f(ByVal e As Foxtable.FormEventArgs)
-        Dim td As WinForm.TreeView = e.Form.Controls("TreeView1")
-        td.BuildTree("案由分类", "一级|二级|三级|四级", "", "")
+        Dim tree As WinForm.TreeView = e.Form.Controls("TreeView1")
+        tree.BuildTree("案由分类", "一级|二级|三级|四级", "", "")
     End Sub
 
     Public Sub ArazoCQH6A9lCCGDO(ByVal e As Foxtable.ControlEventArgs)
@@ -875,8 +866,8 @@ Public Module UserCode
     End Sub
 
     Public Sub A51ViZs0SqzwhW0Kz(ByVal e As Foxtable.FormEventArgs)
-        Dim td As WinForm.TreeView = e.Form.Controls("TreeView1")
-        td.BuildTree("案由分类", "一级|二级|三级|四级", "", "")
+        Dim tree As WinForm.TreeView = e.Form.Controls("TreeView1")
+        tree.BuildTree("案由分类", "一级|二级|三级|四级", "", "")
     End Sub
 
     Public Sub Ad8gWtgS2D2pLtvrh(ByVal e As Foxtable.TreeViewEventArgs)
@@ -937,9 +928,7 @@ Public Module UserCode
         Dim startDate As DateTime = OO_00oOO.Tables("顾问单位.工作记录").Current("开始时间")
         Dim endDate As DateTime = OO_00oOO.Tables("顾问单位.工作记录").Current("结束时间")
         If Not OO_00oOO.Tables("顾问单位.工作记录").Current.IsNull("结束时间") Then
-            Dim ts As TimeSpan
-            ts = endDate - startDate
-            OO_00oOO.Tables("顾问单位.工作记录").Current("工作时长") = ts.TotalMinutes
+            OO_00oOO.Tables("顾问单位.工作记录").Current("工作时长") = (endDate - startDate).TotalMinutes
         End If
 
     End Sub
@@ -970,8 +959,8 @@ Public Module UserCode
     End Sub
 
     Public Sub AIAghwIKCTxyvAsLM(ByVal e As Foxtable.FormEventArgs)
-        Dim td As WinForm.TreeView = e.Form.Controls("TreeView1")
-        td.BuildTree("法规库分类", "上级|名称", "", "")
+        Dim tree As WinForm.TreeView = e.Form.Controls("TreeView1")
+        tree.BuildTree("法规库分类", "上级|名称", "", "")
     End Sub
 
     Public Sub AS1yPvkM8V0QFlT7q(ByVal e As Foxtable.ControlEventArgs)
@@ -1003,17 +992,17 @@ Public Module UserCode
     End Sub
 
     Public Sub A4znr90720H5Hu2Jp(ByVal e As Foxtable.TreeViewEventArgs)
-        Dim filter1 As String
+        Dim filterStr As String
         Dim r As DataRow = e.Node.DataRow
         If e.Node.Text <> "显示所有行" Then
             Select Case e.Node.Level
                 Case 0
                 Case 1
 
-                    filter1 = "[分类] = '" & r("名称") & "'"
+                    filterStr = "[分类] = '" & r("名称") & "'"
             End Select
         End If
-        OO_00oOO.Tables("案例法规库").Filter = filter1
+        OO_00oOO.Tables("案例法规库").Filter = filterStr
     End Sub
 
     Public Sub A1HWTZ2PmuKIMO9Kx(ByVal e As Foxtable.ControlEventArgs)
